@@ -21,6 +21,11 @@ Public Class HostTests
         Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
     End Function
 
+    ''' <summary>What launch prints of the first Steam root, then Found and PreLaunchTasks' result.</summary>
+    Private Shared Function LaunchLines(ByVal strFound As String, ByVal strResult As String) As String
+        Return "LaunchExeFolder = C:\Program Files\Steam" & vbLf & "GameExeFolder = C:\Program Files\Steam" & vbLf & "Parameters = -silent -applaunch 201700" & vbLf & "Found = " & strFound & vbLf & "PreLaunchTasks = " & strResult
+    End Function
+
     <Fact>
     Public Sub LaunchFindsTheGamePointsItsMotionHereAndForwardsItsPackets()
         Dim strFolder As String = NewFolder()
@@ -40,7 +45,7 @@ Public Class HostTests
             Loop Until strLine Is Nothing OrElse strLine = "forwarding to port " & intPort
             Assert.Contains("GameName = Dirt Showdown (Steam)", objOut.ToString())
             Assert.Contains("MotionConv = GARRIMEX.GamePlugins.DirtShowdownSteam.Dirt3ExtraData_Motion_V1", objOut.ToString())
-            Assert.Contains("LaunchExeFolder = C:\Program Files\Steam" & vbLf & "GameExeFolder = C:\Program Files\Steam" & vbLf & "Parameters = -silent -applaunch 201700" & vbLf & "Found = True" & vbLf & "PreLaunchTasks = NotExecuted", objOut.ToString().Replace(vbCr, ""))
+            Assert.Contains(LaunchLines("True", "NotExecuted"), objOut.ToString().Replace(vbCr, ""))
             Assert.Equal("<motion enabled=""true"" ip=""127.0.0.1"" port=""10001"" delay=""1"" extradata=""1""/>", File.ReadAllLines(strSettings)(1))
 
             Dim bytPacket As Byte() = ForwarderTests.Packet(0.5)
@@ -65,7 +70,7 @@ Public Class HostTests
             objHost.StandardInput.WriteLine("launch")
             objHost.StandardInput.Close()
             Dim strOut As String = objHost.StandardOutput.ReadToEnd().Replace(vbCr, "")
-            Assert.Contains("LaunchExeFolder = C:\Program Files\Steam" & vbLf & "GameExeFolder = C:\Program Files\Steam" & vbLf & "Parameters = -silent -applaunch 201700" & vbLf & "Found = False" & vbLf & "PreLaunchTasks = FileNotFoundFailure", strOut)
+            Assert.Contains(LaunchLines("False", "FileNotFoundFailure"), strOut)
             objHost.WaitForExit()
         End Using
     End Sub
