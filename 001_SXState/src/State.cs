@@ -19,12 +19,12 @@ namespace SXState
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			add
 			{
-				this.PropertyChangedEvent = (PropertyChangedEventHandler)System.Delegate.Combine(this.PropertyChangedEvent, value);
+				this.PropertyChangedEvent += value;
 			}
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			remove
 			{
-				this.PropertyChangedEvent = (PropertyChangedEventHandler)System.Delegate.Remove(this.PropertyChangedEvent, value);
+				this.PropertyChangedEvent -= value;
 			}
 		}
 		
@@ -85,7 +85,7 @@ namespace SXState
 		private GARRIMEX.GameDataServer.Server _GDS;
 		
 		//Handle to the game window, if there is one
-		public IntPtr hwndWindowHandleOfRunningGame = (IntPtr)0;
+		public IntPtr hwndWindowHandleOfRunningGame = IntPtr.Zero;
 		
 		//Process ID of running game (if there is one)
 		public int intProcessIDOfRunningGame = 0;
