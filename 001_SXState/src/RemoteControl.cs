@@ -65,21 +65,21 @@ namespace SXState
 		/// </summary>
 		public void RaiseMoveSimSetupsLeftEvent()
 		{
-			MoveSimSetupsLeftEventEventHandler MoveSimSetupsLeftEvent = this.MoveSimSetupsLeftEventEvent;
-			if (MoveSimSetupsLeftEvent != null)
+			MoveSimSetupsLeftEventEventHandler handler = this.MoveSimSetupsLeftEventEvent;
+			if (handler != null)
 			{
 				// Handlers run on the caller's thread, one after another; an exception from one
 				// stops the rest and reaches the caller.
-				MoveSimSetupsLeftEvent();
+				handler();
 			}
 		}
 		
 		public void RaiseMoveSimSetupsRightEvent()
 		{
-			MoveSimSetupsRightEventEventHandler MoveSimSetupsRightEvent = this.MoveSimSetupsRightEventEvent;
-			if (MoveSimSetupsRightEvent != null)
+			MoveSimSetupsRightEventEventHandler handler = this.MoveSimSetupsRightEventEvent;
+			if (handler != null)
 			{
-				MoveSimSetupsRightEvent();
+				handler();
 			}
 		}
 		
@@ -90,10 +90,10 @@ namespace SXState
 		/// </summary>
 		public void RaiseLaunchSelectedSimSetupEvent()
 		{
-			LaunchSelectedSimSetupEventEventHandler LaunchSelectedSimSetupEvent = this.LaunchSelectedSimSetupEventEvent;
-			if (LaunchSelectedSimSetupEvent != null)
+			LaunchSelectedSimSetupEventEventHandler handler = this.LaunchSelectedSimSetupEventEvent;
+			if (handler != null)
 			{
-				LaunchSelectedSimSetupEvent();
+				handler();
 			}
 		}
 		

@@ -32,10 +32,10 @@ namespace SXState
 		{
 			// Local copy guards against the last handler unsubscribing between the null test and
 			// the call.
-			PropertyChangedEventHandler PropertyChangedEvent = this.PropertyChangedEvent;
-			if (!ReferenceEquals(PropertyChangedEvent, null))
+			PropertyChangedEventHandler handler = this.PropertyChangedEvent;
+			if (handler != null)
 			{
-				PropertyChangedEvent(this, new PropertyChangedEventArgs(info));
+				handler(this, new PropertyChangedEventArgs(info));
 			}
 		}
 		
