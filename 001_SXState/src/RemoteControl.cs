@@ -1,6 +1,4 @@
-using Microsoft.VisualBasic;
 using System.Runtime.CompilerServices;
-using Microsoft.VisualBasic.CompilerServices;
 
 namespace SXState
 {

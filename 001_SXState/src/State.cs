@@ -1,8 +1,6 @@
 using System;
 using System.ComponentModel;
-using System.Collections.Generic;
 using System.Runtime.CompilerServices;
-using Microsoft.VisualBasic.CompilerServices;
 
 namespace SXState
 {
