@@ -168,9 +168,9 @@ Public Class PluginShell
         Try
             Dim strProtocolConfigPath As String
             ' This must stay the same path that AutoDetectedGameInfo checks.
-            strProtocolConfigPath = Path.Combine(New String() {Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments).ToString, "My Games", "DiRT Showdown", "hardwaresettings", "hardware_settings_config.xml"})
+            strProtocolConfigPath = Path.Combine(New String() {Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "My Games", "DiRT Showdown", "hardwaresettings", "hardware_settings_config.xml"})
             Dim strIPAddress As String = "127.0.0.1"
-            Dim strNewXMLData As String = "<motion enabled=" & Chr(34).ToString & "true" & Chr(34).ToString & " ip=" & Chr(34).ToString & strIPAddress & Chr(34).ToString & " port=" & Chr(34).ToString & "10001" & Chr(34).ToString & " delay=" & Chr(34).ToString & "1" & Chr(34).ToString & " extradata=" & Chr(34).ToString & "1" & Chr(34).ToString & "/>"
+            Dim strNewXMLData As String = "<motion enabled=" & Chr(34) & "true" & Chr(34) & " ip=" & Chr(34) & strIPAddress & Chr(34) & " port=" & Chr(34) & "10001" & Chr(34) & " delay=" & Chr(34) & "1" & Chr(34) & " extradata=" & Chr(34) & "1" & Chr(34) & "/>"
             ' If the settings file is missing, nothing is edited and the method returns before the
             ' replace.
             If Not File.Exists(strProtocolConfigPath) Then Return PluginExecuteResult.FileNotFoundFailure
