@@ -25,7 +25,7 @@ Public Class PluginShell
         'application can light up the angle brackets button for entering the path.
         Dim objResult As New AutoDetectedGameInfo
         'From top to bottom, this is an ordered list of possible locations for the Steam apps.
-        If (File.Exists("C:\Program Files\Steam\steamapps\dirt showdown content.ncf") And File.Exists(Path.Combine(New String() {Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "My Games", "DiRT Showdown", "hardwaresettings", "hardware_settings_config.xml"}))) Then
+        If (File.Exists("C:\Program Files\Steam\steamapps\dirt showdown content.ncf") And File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "My Games", "DiRT Showdown", "hardwaresettings", "hardware_settings_config.xml"))) Then
             ' The executable launched is Steam, but the one to wait on is the game, because Steam
             ' starts the game itself.
             objResult.ExeToLaunch = "Steam.exe"
@@ -37,7 +37,7 @@ Public Class PluginShell
             objResult.Parameters = "-silent -applaunch 201700"
             objResult.Found = True
             Return objResult
-        ElseIf (File.Exists("C:\Program Files (x86)\Steam\steamapps\dirt showdown content.ncf") And File.Exists(Path.Combine(New String() {Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "My Games", "DiRT Showdown", "hardwaresettings", "hardware_settings_config.xml"}))) Then
+        ElseIf (File.Exists("C:\Program Files (x86)\Steam\steamapps\dirt showdown content.ncf") And File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "My Games", "DiRT Showdown", "hardwaresettings", "hardware_settings_config.xml"))) Then
             objResult.ExeToLaunch = "Steam.exe"
             objResult.ExeToWaitOn = "showdown_avx.exe"
             objResult.LaunchExeFolder = "C:\Program Files (x86)\Steam"
@@ -45,7 +45,7 @@ Public Class PluginShell
             objResult.Parameters = "-silent -applaunch 201700"
             objResult.Found = True
             Return objResult
-        ElseIf (File.Exists("D:\Program Files\Steam\steamapps\dirt showdown content.ncf") And File.Exists(Path.Combine(New String() {Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "My Games", "DiRT Showdown", "hardwaresettings", "hardware_settings_config.xml"}))) Then
+        ElseIf (File.Exists("D:\Program Files\Steam\steamapps\dirt showdown content.ncf") And File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "My Games", "DiRT Showdown", "hardwaresettings", "hardware_settings_config.xml"))) Then
             objResult.ExeToLaunch = "Steam.exe"
             objResult.ExeToWaitOn = "showdown_avx.exe"
             objResult.LaunchExeFolder = "D:\Program Files\Steam"
@@ -53,7 +53,7 @@ Public Class PluginShell
             objResult.Parameters = "-silent -applaunch 201700"
             objResult.Found = True
             Return objResult
-        ElseIf (File.Exists("D:\Program Files (x86)\Steam\steamapps\dirt showdown content.ncf") And File.Exists(Path.Combine(New String() {Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "My Games", "DiRT Showdown", "hardwaresettings", "hardware_settings_config.xml"}))) Then
+        ElseIf (File.Exists("D:\Program Files (x86)\Steam\steamapps\dirt showdown content.ncf") And File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "My Games", "DiRT Showdown", "hardwaresettings", "hardware_settings_config.xml"))) Then
             objResult.ExeToLaunch = "Steam.exe"
             objResult.ExeToWaitOn = "showdown_avx.exe"
             objResult.LaunchExeFolder = "D:\Program Files (x86)\Steam"
@@ -168,7 +168,7 @@ Public Class PluginShell
         Try
             Dim strProtocolConfigPath As String
             ' This must stay the same path that AutoDetectedGameInfo checks.
-            strProtocolConfigPath = Path.Combine(New String() {Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "My Games", "DiRT Showdown", "hardwaresettings", "hardware_settings_config.xml"})
+            strProtocolConfigPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "My Games", "DiRT Showdown", "hardwaresettings", "hardware_settings_config.xml")
             Dim strIPAddress As String = "127.0.0.1"
             Dim strNewXMLData As String = "<motion enabled=" & Chr(34) & "true" & Chr(34) & " ip=" & Chr(34) & strIPAddress & Chr(34) & " port=" & Chr(34) & "10001" & Chr(34) & " delay=" & Chr(34) & "1" & Chr(34) & " extradata=" & Chr(34) & "1" & Chr(34) & "/>"
             ' If the settings file is missing, nothing is edited and the method returns before the
