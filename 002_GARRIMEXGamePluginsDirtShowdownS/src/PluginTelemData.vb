@@ -13,7 +13,7 @@ Public Class PluginTelemData
 
     Dim _AutoMaxRPM As Integer = 5000
 
-    Const ShiftLightRMPThreshold As Integer = 300
+    Const ShiftLightRPMThreshold As Integer = 300
 
     Public Sub New()
         IsEventDriven = False
