@@ -174,7 +174,7 @@ Public Class PluginShell
             ' If the settings file is missing, nothing is edited and the method returns before the
             ' replace.
             If Not File.Exists(strProtocolConfigPath) Then Return PluginExecuteResult.FileNotFoundFailure
-            'Try to find the XLM data in the right place and replace it.
+            'Try to find the XML data in the right place and replace it.
             Utilities.FindFileLineAndReplace(strProtocolConfigPath, "<motion enabled", strNewXMLData)
 
             ' Returns NotExecuted even after the line was replaced. Any exception in this block is
